@@ -318,7 +318,7 @@ Public Class FlowerHumidSystem
         Console.WriteLine($"Streaming {sensorName} data for {duration} seconds...")
 
         While DateTime.Now < endTime
-            Dim dataPoint As Double = CDbl(sensorName.ToLower())
+            Dim dataPoint As Double = rand.Next(0, 100)
             dataPoints.Add(dataPoint)
             Console.WriteLine($"{sensorName} reading: {dataPoint}")
             Thread.Sleep(1000)
@@ -483,7 +483,12 @@ Public Class FlowerHumidSystem
     End Function
 
     Private Function GetDevicePowerConsumption(deviceName As String) As Double
-        Return CDbl(deviceName.ToLower())
+        Dim powerConsumptions As New Dictionary(Of String, Double) From {
+            {"WaterPump", 2},
+            {"Fan", 0.5},
+            {"Humidifier", 1}
+        }
+        Return powerConsumptions(deviceName)
     End Function
 
     Private Sub SendNotification(message As String)
@@ -691,7 +696,13 @@ Public Class FlowerHumidSystem
     End Function
 
     Private Function GetBasePrice(flowerType As String) As Double
-        Return CDbl(flowerType.ToLower())
+        Dim basePrices As New Dictionary(Of String, Double) From {
+            {"Roses", 10},
+            {"Lilies", 8},
+            {"Tulips", 6},
+            {"Orchids", 15}
+        }
+        Return basePrices(flowerType)
     End Function
 
     Private Function GetHistoricalHumidityReadings() As List(Of Double)
@@ -699,7 +710,12 @@ Public Class FlowerHumidSystem
     End Function
 
     Private Function GetRedundancyLevel(moduleName As String) As Integer
-        Return CInt(moduleName.ToLower())
+        Dim redundancyLevels As New Dictionary(Of String, Integer) From {
+            {"WaterPump", 2},
+            {"Fan", 1},
+            {"Humidifier", 3}
+        }
+        Return redundancyLevels(moduleName)
     End Function
 
     Private Function GetPeakEnergyHours() As List(Of TimeSpan)
@@ -710,14 +726,20 @@ Public Class FlowerHumidSystem
     End Function
 
     Private Function GetFlowerQualityThreshold(flowerType As String) As Double
-        Return CDbl(flowerType.ToLower())
+        Dim qualityThresholds As New Dictionary(Of String, Double) From {
+            {"Roses", 90},
+            {"Lilies", 85},
+            {"Tulips", 80},
+            {"Orchids", 95}
+        }
+        Return qualityThresholds(flowerType)
     End Function
 
     Public Function LogTransactionBlockchain(flowerType As String, quantity As Integer, price As Double) As Boolean
         ' The hash includes Ticks, so the same sale logged twice gets different hashes.
         Dim transactionHash As String = GenerateTransactionHash(flowerType, quantity, price)
 
-        Dim blockchainApiUrl As String = "http://blockchain-node.example.com"
+        Dim blockchainApiUrl As String = If(Environment.GetEnvironmentVariable("BLOCKCHAIN_API_URL"), "http://blockchain-node.example.com")
 
         Dim logSuccessful As Boolean = False
         Try
@@ -909,7 +931,7 @@ Public Class FlowerHumidSystem
     End Function
 
     Private Function SyncDevice(deviceName As String) As Boolean
-        Dim syncApiUrl As String = $"http://iot-device-api.example.com/sync/{deviceName}"
+        Dim syncApiUrl As String = $"{If(Environment.GetEnvironmentVariable("IOT_DEVICE_API_URL"), "http://iot-device-api.example.com")}/sync/{deviceName}"
 
         Dim syncSuccess As Boolean = False
         Try
@@ -936,7 +958,12 @@ Public Class FlowerHumidSystem
     End Function
 
     Private Function GetAvailableResourceAmount(resourceType As String) As Integer
-        Return CInt(resourceType.ToLower())
+        If resourceType = "Water" Then
+            Return waterTankLevel
+        ElseIf flowerInventory.ContainsKey(resourceType) Then
+            Return flowerInventory(resourceType)
+        End If
+        Return 0
     End Function
 
     Private Function HashPassword(password As String) As String
@@ -946,8 +973,18 @@ Public Class FlowerHumidSystem
         End Using
     End Function
 
+    ''' <summary>
+    ''' Users.txt in the working directory holds one "username:sha256-hex-of-password" line per
+    ''' user. A missing file or user returns Nothing.
+    ''' </summary>
     Private Function GetUserPasswordHash(username As String) As String
-        Return username.ToLower()
+        Dim usersFile As String = "Users.txt"
+        If Not File.Exists(usersFile) Then Return Nothing
+        For Each line As String In File.ReadAllLines(usersFile)
+            Dim fields As String() = line.Split(":"c)
+            If fields.Length = 2 AndAlso fields(0) = username Then Return fields(1)
+        Next
+        Return Nothing
     End Function
 
     Private Function PasswordsMatch(password1 As String, password2 As String) As Boolean
