@@ -46,13 +46,16 @@ Public Class HelperJobTests
 
     <Fact>
     Public Sub UsersAreAuthenticatedFromUsersFile()
+        Dim passwordHash As String
         Using hasher As SHA256 = SHA256.Create()
-            Dim passwordHash As String = BitConverter.ToString(hasher.ComputeHash(Encoding.UTF8.GetBytes("s3cret"))).Replace("-", "")
+            passwordHash = BitConverter.ToString(hasher.ComputeHash(Encoding.UTF8.GetBytes("s3cret"))).Replace("-", "")
             File.WriteAllLines("Users.txt", {"bob:0000", $"alice:{passwordHash}"})
         End Using
         Try
             Assert.True(station.AuthenticateUser("alice", "s3cret"))
             Assert.False(station.AuthenticateUser("alice", "wrong"))
+            ' A user name that equals a password's hash is no account.
+            Assert.False(station.AuthenticateUser(passwordHash, "s3cret"))
             Assert.Contains("User carol not found.", StationTests.CaptureOutput(Sub() station.AuthenticateUser("carol", "s3cret")))
         Finally
             File.Delete("Users.txt")
