@@ -674,18 +674,16 @@ Public Class FlowerHumidSystem
     ''' minute 21, at 89.5, without sleeping again.
     ''' </summary>
     Public Function MonitorFlowerQuality(flowerType As String, monitoringDurationMinutes As Integer) As Boolean
-        Dim baseQualityScore As Double = GetFlowerQualityThreshold(flowerType)
+        Dim qualityThreshold As Double = GetFlowerQualityThreshold(flowerType)
         Dim currentQualityScore As Double = 100.0 ' Start with perfect quality
         Dim qualityDecayRatePerMinute As Double = 0.5
 
-        Dim totalMinutes As Integer = monitoringDurationMinutes
-
-        For minute As Integer = 1 To totalMinutes
+        For minute As Integer = 1 To monitoringDurationMinutes
             currentQualityScore -= qualityDecayRatePerMinute
             Console.WriteLine($"Monitoring {flowerType} quality... Current score: {currentQualityScore:F2}")
 
-            If currentQualityScore < baseQualityScore Then
-                Console.WriteLine($"{flowerType} quality dropped below threshold ({baseQualityScore}). Action required!")
+            If currentQualityScore < qualityThreshold Then
+                Console.WriteLine($"{flowerType} quality dropped below threshold ({qualityThreshold}). Action required!")
                 Return False
             End If
             Thread.Sleep(60000) ' Simulate 1-minute interval
