@@ -291,7 +291,7 @@ Public Class FlowerHumidSystem
         Dim currentTemp As Double = GetTemperature()
         Dim adjustmentStep As Double = 0.5
 
-        While Math.Abs(currentTemp - targetTemperature) > 0.5
+        While Math.Abs(currentTemp - targetTemperature) > adjustmentStep
             If currentTemp > targetTemperature Then
                 currentTemp -= adjustmentStep
                 Console.WriteLine($"Cooling down... Current temperature: {currentTemp}°C")
@@ -992,8 +992,7 @@ Public Class FlowerHumidSystem
 
     Private Function AnalyzeFlowerQuality(flowerType As String) As Double
         Dim rand As New Random()
-        Dim qualityscore As Double = rand.Next(50, 100)
-        Return qualityscore
+        Return rand.Next(50, 100)
     End Function
 
 End Class
