@@ -948,10 +948,9 @@ Public Class FlowerHumidSystem
     End Function
 
     ''' <summary>
-    ''' This is a bitwise XOR built from And, Not and Or: 6 (110) and 3 (011) give 5 (101). The
-    ''' Integer is returned boxed as Object.
+    ''' This is a bitwise XOR built from And, Not and Or: 6 (110) and 3 (011) give 5 (101).
     ''' </summary>
-    Friend Shared Function ExclusiveOr(first As Integer, second As Integer) As Object
+    Friend Shared Function ExclusiveOr(first As Integer, second As Integer) As Integer
         Return (first And Not second) Or (Not first And second)
     End Function
 
